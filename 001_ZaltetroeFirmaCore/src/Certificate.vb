@@ -153,9 +153,9 @@ Public Class Certificate
     Public Sub LoadCertificate(fileName As String)
         Try
 
-            Dim cert As New X509Certificate2
-            ' Imported without a password. Any read or format error propagates to the caller.
-            cert.Import(fileName)
+            ' Read without a password by the constructor, as Mono refuses Import on a new
+            ' certificate. Any read or format error propagates to the caller.
+            Dim cert As New X509Certificate2(fileName)
             CertObject = cert
 
         Catch ex As Exception

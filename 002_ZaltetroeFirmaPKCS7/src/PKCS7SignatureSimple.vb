@@ -47,12 +47,10 @@ Public Class PKCS7SignatureSimple
         Dim _validation As New Core.ValidationDetail
         Dim _cert As New Core.Certificate
         Dim _cms As New SignedCms
-        ' Decode runs outside the Try, so malformed input throws instead of returning a result
-        ' with Integrity False.
-        _cms.Decode(signature)
 
         Try
             _validation.Integrity = True
+            _cms.Decode(signature)
 
             If certificate Is Nothing Then
                 ' With signatureOnly True, only the signature is checked, not the signer

@@ -26,7 +26,7 @@ Namespace efToken
         <System.Runtime.Serialization.OptionalFieldAttribute()> _
         Private MessageExceptionField As ArrayOfString
 
-        <Global.System.Diagnostics.DebuggerBrowsableAttribute(Global.System.Diagnostics.DebuggerBrowsableState.Never), Global.System.CodeDom.Compiler.GeneratedCodeAttribute("System.Runtime.Serialization", "4.0.0.0")> _
+        <Global.System.CodeDom.Compiler.GeneratedCodeAttribute("System.Runtime.Serialization", "4.0.0.0")> _
         Public Event PropertyChanged As Global.System.ComponentModel.PropertyChangedEventHandler Implements Global.System.ComponentModel.INotifyPropertyChanged.PropertyChanged
 
         <Global.System.CodeDom.Compiler.GeneratedCodeAttribute("System.Runtime.Serialization", "4.0.0.0")> _
@@ -186,6 +186,16 @@ Namespace efToken
             End Set
         End Property
 
+    End Class
+
+    ''' <summary>
+    ''' The messages of a reply, each as a string element.
+    ''' </summary>
+    <System.Serializable()> _
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Runtime.Serialization", "4.0.0.0")> _
+    <System.Runtime.Serialization.CollectionDataContractAttribute(Name:="ArrayOfString", [Namespace]:="http://tempuri.org/", ItemName:="string")> _
+    Public Class ArrayOfString
+        Inherits System.Collections.Generic.List(Of String)
     End Class
 
 End Namespace

@@ -88,7 +88,10 @@ Namespace efToken
 
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
         Public Function AutorizeTokenSessionAsync(ByVal request As efToken.AutorizeTokenSessionRequest) As System.Threading.Tasks.Task(Of efToken.AutorizeTokenSessionResponse) Implements efToken.tokenoperationsSoap.AutorizeTokenSessionAsync
-            Return MyBase.Channel.AutorizeTokenSessionAsync(request)
+            ' Mono's WCF reads the reply of a Task operation as a wrapper of its own, so the task runs
+            ' the synchronous call of the same operation.
+            Dim channel = MyBase.Channel
+            Return System.Threading.Tasks.Task.Run(Function() channel.AutorizeTokenSession(request))
         End Function
 
         ''' <summary>
@@ -128,7 +131,8 @@ Namespace efToken
 
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
         Public Function efToken_tokenoperationsSoap_ValidateUserTokenAsync(ByVal request As efToken.ValidateUserTokenRequest) As System.Threading.Tasks.Task(Of efToken.ValidateUserTokenResponse) Implements efToken.tokenoperationsSoap.ValidateUserTokenAsync
-            Return MyBase.Channel.ValidateUserTokenAsync(request)
+            Dim channel = MyBase.Channel
+            Return System.Threading.Tasks.Task.Run(Function() channel.ValidateUserToken(request))
         End Function
 
         ''' <summary>
@@ -141,5 +145,60 @@ Namespace efToken
             inValue.Body.IdentificationId = IdentificationId
             Return CType(Me, efToken.tokenoperationsSoap).ValidateUserTokenAsync(inValue)
         End Function
+    End Class
+    ''' <summary>
+    ''' Request and reply messages of the two operations. Each body is the wrapper element of its
+    ''' operation in http://tempuri.org/, with its members in the order given.
+    ''' </summary>
+    <System.ServiceModel.MessageContractAttribute(IsWrapped:=False)> _
+    Public Class AutorizeTokenSessionRequest
+        <System.ServiceModel.MessageBodyMemberAttribute(Name:="AutorizeTokenSession", [Namespace]:="http://tempuri.org/", Order:=0)> _
+        Public Body As efToken.AutorizeTokenSessionRequestBody
+    End Class
+
+    <System.Runtime.Serialization.DataContractAttribute([Namespace]:="http://tempuri.org/")> _
+    Public Class AutorizeTokenSessionRequestBody
+        <System.Runtime.Serialization.DataMemberAttribute(EmitDefaultValue:=False, Order:=0)> _
+        Public SessionID As String
+        <System.Runtime.Serialization.DataMemberAttribute(EmitDefaultValue:=False, Order:=1)> _
+        Public IdentificationId As String
+        <System.Runtime.Serialization.DataMemberAttribute(EmitDefaultValue:=False, Order:=2)> _
+        Public SessionSignature() As Byte
+    End Class
+
+    <System.ServiceModel.MessageContractAttribute(IsWrapped:=False)> _
+    Public Class AutorizeTokenSessionResponse
+        <System.ServiceModel.MessageBodyMemberAttribute(Name:="AutorizeTokenSessionResponse", [Namespace]:="http://tempuri.org/", Order:=0)> _
+        Public Body As efToken.AutorizeTokenSessionResponseBody
+    End Class
+
+    <System.Runtime.Serialization.DataContractAttribute([Namespace]:="http://tempuri.org/")> _
+    Public Class AutorizeTokenSessionResponseBody
+        <System.Runtime.Serialization.DataMemberAttribute(EmitDefaultValue:=False, Order:=0)> _
+        Public AutorizeTokenSessionResult As efToken.ResponseBase
+    End Class
+
+    <System.ServiceModel.MessageContractAttribute(IsWrapped:=False)> _
+    Public Class ValidateUserTokenRequest
+        <System.ServiceModel.MessageBodyMemberAttribute(Name:="ValidateUserToken", [Namespace]:="http://tempuri.org/", Order:=0)> _
+        Public Body As efToken.ValidateUserTokenRequestBody
+    End Class
+
+    <System.Runtime.Serialization.DataContractAttribute([Namespace]:="http://tempuri.org/")> _
+    Public Class ValidateUserTokenRequestBody
+        <System.Runtime.Serialization.DataMemberAttribute(EmitDefaultValue:=False, Order:=0)> _
+        Public IdentificationId As String
+    End Class
+
+    <System.ServiceModel.MessageContractAttribute(IsWrapped:=False)> _
+    Public Class ValidateUserTokenResponse
+        <System.ServiceModel.MessageBodyMemberAttribute(Name:="ValidateUserTokenResponse", [Namespace]:="http://tempuri.org/", Order:=0)> _
+        Public Body As efToken.ValidateUserTokenResponseBody
+    End Class
+
+    <System.Runtime.Serialization.DataContractAttribute([Namespace]:="http://tempuri.org/")> _
+    Public Class ValidateUserTokenResponseBody
+        <System.Runtime.Serialization.DataMemberAttribute(EmitDefaultValue:=False, Order:=0)> _
+        Public ValidateUserTokenResult As efToken.ResponseUser
     End Class
 End Namespace
