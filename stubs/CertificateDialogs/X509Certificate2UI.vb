@@ -46,7 +46,7 @@ Namespace Global.System.Security.Cryptography.X509Certificates
         ''' Shows the certificate's subject, issuer, serial, validity and thumbprint.
         ''' </summary>
         Public Shared Sub DisplayCertificate(certificate As X509Certificate2, hwndParent As IntPtr)
-            Dim details As New TextBox With {.Multiline = True, .ReadOnly = True, .Dock = DockStyle.Fill, .Text = String.Join(vbCrLf,
+            Dim details As New TextBox With {.Multiline = True, .ReadOnly = True, .TabStop = False, .Dock = DockStyle.Fill, .Text = String.Join(vbCrLf,
                 "Emitido para: " & certificate.Subject, "Emitido por: " & certificate.Issuer, "Número de serie: " & certificate.SerialNumber,
                 "Válido desde " & certificate.NotBefore.ToString("d") & " hasta " & certificate.NotAfter.ToString("d"),
                 "Huella digital: " & certificate.Thumbprint)}
