@@ -17,6 +17,7 @@ Public Class ProgramTests
     Private Program As Process
 
     Public Sub New()
+        ' The programs that the tests start use the tests' store, installed here.
         Dim files = TestStore.Files
         Dim free As New Sockets.TcpListener(IPAddress.Loopback, 0)
         free.Start()
@@ -83,7 +84,8 @@ Public Class ProgramTests
             Return
         End If
         Dim listed = Certificates.GetCertificatesForDigitalSignature(StoreName.My, StoreLocation.CurrentUser).Cast(Of X509Certificate2)().ToList()
-        For i = 1 To listed.FindIndex(Function(c) c.Thumbprint = TestStore.Holder(holder).Thumbprint)
+        Dim chosen = TestStore.Holder(holder).Thumbprint
+        For i = 1 To listed.FindIndex(Function(c) c.Thumbprint = chosen)
             Xdotool("key", "Down")
         Next
         Xdotool("key", "Return")

@@ -9,8 +9,6 @@ Friend Module TestStore
 
     Private ReadOnly _files As New Lazy(Of String)(AddressOf Install)
 
-    Public ReadOnly Repository As String = FindRepository()
-
     ''' <summary>The folder with the CAs' and the holders' files; installs them on first use.</summary>
     Public ReadOnly Property Files As String
         Get
@@ -38,7 +36,7 @@ Friend Module TestStore
         Dim root = Path.Combine(Path.GetTempPath(), "zaltetro-tests-" & Guid.NewGuid().ToString("N"))
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(root, "config"))
         Dim files = Path.Combine(root, "files")
-        Dim setup = Start("bash", Path.Combine(Repository, "stubs", "certificates.sh"), files)
+        Dim setup = Start("bash", Path.Combine(FindRepository(), "stubs", "certificates.sh"), files)
         setup.WaitForExit()
         If setup.ExitCode <> 0 Then Throw New InvalidOperationException("certificates.sh: " & setup.StandardError.ReadToEnd())
         Return files

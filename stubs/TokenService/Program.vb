@@ -31,15 +31,14 @@ Module Program
                     Case "AutorizeTokenSession" : reply = AutorizeTokenSession(operation)
                     Case Else : Throw New InvalidOperationException("Unknown operation " & operation.Name.LocalName)
                 End Select
-                context.Response.ContentType = "text/xml; charset=utf-8"
             Catch ex As Exception
                 Console.WriteLine("Fault: " & ex.Message)
                 context.Response.StatusCode = 500
-                context.Response.ContentType = "text/xml; charset=utf-8"
                 reply = New XElement(Soap + "Fault", New XElement("faultcode", "soap:Client"), New XElement("faultstring", ex.Message))
             End Try
             Dim body = Text.Encoding.UTF8.GetBytes(New XElement(Soap + "Envelope", New XAttribute(XNamespace.Xmlns + "soap", Soap),
                 New XElement(Soap + "Body", reply)).ToString(SaveOptions.DisableFormatting))
+            context.Response.ContentType = "text/xml; charset=utf-8"
             context.Response.OutputStream.Write(body, 0, body.Length)
             context.Response.Close()
         Loop
@@ -57,7 +56,7 @@ Module Program
             result.Add(New XElement(Tempuri + "Processed", True), New XElement(Tempuri + "UserId", UserGuid(id)),
                 New XElement(Tempuri + "User", id), New XElement(Tempuri + "Names", Users(id)), New XElement(Tempuri + "LegalId", id))
         Else
-            result.Add(Refusal("El usuario con identificación " & id & " no está registrado para ingresar por Token."),
+            result.Add(Refusal(NotRegistered(id)),
                 New XElement(Tempuri + "UserId", Guid.Empty))
         End If
         Console.WriteLine("ValidateUserToken " & id & ": Processed " & result.Element(Tempuri + "Processed").Value)
@@ -71,7 +70,7 @@ Module Program
         If session = "" Then
             reason = "La sesión está vacía."
         ElseIf Not Users.ContainsKey(id) Then
-            reason = "El usuario con identificación " & id & " no está registrado para ingresar por Token."
+            reason = NotRegistered(id)
         Else
             Try
                 Dim cms As New SignedCms
@@ -84,6 +83,10 @@ Module Program
         result.Add(If(reason Is Nothing, New XElement(Tempuri + "Processed", True), Refusal(reason)))
         Console.WriteLine("AutorizeTokenSession " & session & " " & id & ": Processed " & (reason Is Nothing) & If(reason Is Nothing, "", " (" & reason & ")"))
         Return New XElement(Tempuri + "AutorizeTokenSessionResponse", result)
+    End Function
+
+    Function NotRegistered(id As String) As String
+        Return "El usuario con identificación " & id & " no está registrado para ingresar por Token."
     End Function
 
     Function Refusal(message As String) As Object()
