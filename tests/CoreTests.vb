@@ -52,6 +52,10 @@ Public Class CoreTests
 
         cert.CertObject = cert.CertObject
         Assert.NotSame(withPassword, cert.CspParameters)
+
+        ' A certificate with no private key has no key parameters, not those of the one before.
+        cert.CertObject = TestStore.Holder("bce")
+        Assert.ThrowsAny(Of Exception)(Function() cert.CspParameters)
     End Sub
 
     <Fact>

@@ -120,7 +120,7 @@ Public Class ProgramTests
 
     <Fact>
     Public Sub BadLinksAreRefused()
-        For Each query In {"p1=120&p2=" & Url & "&v=9.9.9", "p1=0&p2=" & Url & "&v=1.0.0", "p1=120&p2=&v=1.0.0", "p1=120&p3=" & Url & "&v=1.0.0"}
+        For Each query In {"p1=120&p2=" & Url & "&v=9.9.9", "p1=0&p2=" & Url & "&v=1.0.0", "p1=120&p2=&v=1.0.0", "p1=120&p2=http://example.invalid/tokenoperations.asmx&v=1.0.0", "p1=120&p3=" & Url & "&v=1.0.0"}
             For Each started In {Link(query), Link(query).Replace("elrorex://", "http://")}
                 Assert.Null(Open(started))
                 CloseMessage()

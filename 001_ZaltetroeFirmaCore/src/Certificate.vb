@@ -38,8 +38,8 @@ Public Class Certificate
 
     Private ReadOnly Property RSACsp() As RSACryptoServiceProvider
         Get
-            ' Read once and kept. It stays Nothing while no certificate is set. The private key
-            ' must be an RSACryptoServiceProvider, otherwise DirectCast throws.
+            ' Read once and kept until CertObject changes. It stays Nothing while no certificate is
+            ' set. The private key must be an RSACryptoServiceProvider, otherwise DirectCast throws.
             If _rsa Is Nothing And CertObject Is Nothing = False Then _rsa = DirectCast(CertObject.PrivateKey, RSACryptoServiceProvider)
             Return _rsa
         End Get
@@ -126,10 +126,11 @@ Public Class Certificate
         End Get
         Set(ByVal value As X509Certificate2)
 
-            ' Nothing is rejected so the other members can use _CertObject directly. Clearing _csp
-            ' forces the parameters to be rebuilt for the new certificate.
+            ' Nothing is rejected so the other members can use _CertObject directly. Clearing _rsa
+            ' and _csp forces the key and the parameters to be read again for the new certificate.
             If value Is Nothing Then Throw New Exception("[CertObject] no puede estar Nothing")
             _CertObject = value
+            _rsa = Nothing
             _csp = Nothing
 
         End Set
@@ -241,6 +242,7 @@ Public Class Certificate
         validationDet.DetailInformation &= strStatus
         ' Only Identity is set here. Integrity keeps whatever value it already had.
         validationDet.Identity = isValid
+        chain.Dispose()
 
         Return isValid
 

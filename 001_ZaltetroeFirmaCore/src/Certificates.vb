@@ -25,6 +25,7 @@ Public Class Certificates
             ' certificates that fail validation are dropped too. No matches gives an empty
             ' collection.
             Dim resp As X509Certificate2Collection = store.Certificates.Find(X509FindType.FindByKeyUsage, X509KeyUsageFlags.DigitalSignature, validOnly)
+            store.Close()
 
             Return resp
         Catch ex As Exception
@@ -41,6 +42,7 @@ Public Class Certificates
             ' Matches on the serial number string. Only the first match is used, and Nothing is
             ' returned when none is found.
             Dim coll As X509Certificate2Collection = store.Certificates.Find(X509FindType.FindBySerialNumber, certificateSerial, validOnly)
+            store.Close()
             If coll.Count > 0 Then
                 resp = New Certificate
                 resp.CertObject = coll(0)
@@ -62,6 +64,7 @@ Public Class Certificates
             store.Open(flags)
 
             Dim coll As X509Certificate2Collection = store.Certificates.Find(X509FindType.FindBySerialNumber, certificateSerial, validOnly)
+            store.Close()
 
             If coll.Count > 0 Then
                 resp = New Certificate
@@ -90,6 +93,7 @@ Public Class Certificates
             store.Open(flags)
 
             Dim coll As X509Certificate2Collection = store.Certificates.Find(X509FindType.FindByKeyUsage, X509KeyUsageFlags.DigitalSignature, validOnly)
+            store.Close()
             ' Single selection only. Cancelling yields an empty collection, so Nothing is
             ' returned.
             Dim newColl As X509Certificate2Collection = X509Certificate2UI.SelectFromCollection(coll,

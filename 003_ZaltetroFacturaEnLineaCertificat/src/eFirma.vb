@@ -59,7 +59,8 @@ Public Class eFirma
                 'Seteamos parametro del webservice
                 If (parameters.GetKey(1) = "p2") Then
                     ws_parameter = parameters.Get(1)
-                    If (String.IsNullOrEmpty(ws_parameter)) Then
+                    'Solo un servicio en el host del endpoint configurado (app.config)
+                    If (String.IsNullOrEmpty(ws_parameter)) OrElse New Uri(ws_parameter).Host <> New efToken.tokenoperationsSoapClient().Endpoint.Address.Uri.Host Then
                         Throw New Exception("Ocurrió un error al cargar los parametros.")
                     End If
                 Else
@@ -122,6 +123,8 @@ Public Class eFirma
 
             If Not tCert.CertObject.HasPrivateKey Then
                 MessageBox.Show("No tiene clave privada para firmar!")
+                CleanControls()
+                Return
             End If
 
             Dim CertIssuer As String = tCert.CertObject.Issuer
@@ -131,10 +134,10 @@ Public Class eFirma
 
             Identificacion = tId
             'Verificamos
-            If My.Settings.UserTest IsNot String.Empty Then
+            If My.Settings.UserTest <> String.Empty Then
                 Identificacion = My.Settings.UserTest
             End If
-            If (Identificacion Is String.Empty) Then
+            If (Identificacion = String.Empty) Then
                 Throw New System.ApplicationException("No tiene una identificación válida asociada.")
             End If
             'Indicamos al webservice que nosarrogamos la session
@@ -144,6 +147,7 @@ Public Class eFirma
                 Dim customer = New Zaltetro.FacturaEnLinea.CertificateTool.efToken.tokenoperationsSoapClient
                 customer.Endpoint.Address = New EndpointAddress(ws_parameter)
                 result = customer.ValidateUserToken(Identificacion)
+                customer.Close()
 
             Catch ex As Exception
                 Dim errorDetails = ""
@@ -188,8 +192,8 @@ Public Class eFirma
                 tNombre = tNombre + " " + Me.GetRawData(tCert.CertObject.Extensions.Item("1.3.6.1.4.1.37947.3.4")) 'apellido2
             End If
             NombreLabel.Text = "Certificado de " + tNombre.ToUpper
-            VigenciaLabel.Text = "Compañia: " + tCIa
-            CiaLabel.Text = "Validez: " + tCert.CertObject.NotBefore.ToString("d") + " - " + tCert.CertObject.NotAfter.ToString("d")
+            CiaLabel.Text = "Compañia: " + tCIa
+            VigenciaLabel.Text = "Validez: " + tCert.CertObject.NotBefore.ToString("d") + " - " + tCert.CertObject.NotAfter.ToString("d")
             LoadingLabel.Text = String.Empty
         Catch ex As Exception
             MessageBox.Show("Error al validar el certificado: " & vbCrLf & ex.Message)
@@ -221,6 +225,7 @@ Public Class eFirma
             End If
             If Not tCert.CertObject.HasPrivateKey Then
                 MessageBox.Show("No tiene clave privada para firmar!")
+                Return
             End If
             'need a long Session ID
             Dim rsaParams As String = ""
@@ -239,6 +244,7 @@ Public Class eFirma
                 Dim autorizeService = New Zaltetro.FacturaEnLinea.CertificateTool.efToken.tokenoperationsSoapClient
                 autorizeService.Endpoint.Address = New EndpointAddress(ws_parameter)
                 autorizeResult = autorizeService.AutorizeTokenSession(SessionId, Identificacion, ResultAsBytes)
+                autorizeService.Close()
 
             Catch ex As Exception
                 Dim errorDetails = ""
