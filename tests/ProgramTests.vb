@@ -136,6 +136,8 @@ Public Class ProgramTests
         Dim window = Open(Link())
         ReadCertificate(window, "securitydata")
         WaitFor(Function() Served("ValidateUserToken " & Known & ": Processed true"))
+        ' Shown once the form is done with the reading, when the selection dialog is gone too.
+        WaitFor(Function() Xdotool("search", "--onlyvisible", "--name", "^Certificado de JUAN CARLOS PEREZ LOPEZ$") <> "")
 
         Click(window, 389, 257)
         WaitFor(Function() Served("AutorizeTokenSession abc123 " & Known & ": Processed True"))
