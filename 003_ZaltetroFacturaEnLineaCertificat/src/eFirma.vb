@@ -232,8 +232,8 @@ Public Class eFirma
             Dim targetString As String = SessionId & DateTime.UtcNow.ToString()
             Dim byteString As Byte() = System.Text.Encoding.UTF8.GetBytes(targetString)
 
-            Dim SHA1 = New PKCS7SignatureSimple(tCert)
-            Dim ResultAsBytes As Byte() = SHA1.SignBytes(byteString, True, False)
+            Dim signer = New PKCS7SignatureSimple(tCert)
+            Dim ResultAsBytes As Byte() = signer.SignBytes(byteString, True, False)
             'get the signature of SessionID for processing Login
             If ResultAsBytes Is Nothing Then Throw New System.ApplicationException("No se puedo realizar el proceso.")
             rsaParams = Convert.ToBase64String(ResultAsBytes)
