@@ -36,15 +36,13 @@ Public Class eFirma
 
         ' Agregue cualquier inicialización después de la llamada a InitializeComponent().
         Try
-            Dim canContinue As Boolean = True
             Dim arguments As System.Collections.ObjectModel.ReadOnlyCollection(Of String) _
             = My.Application.CommandLineArgs
             If ((arguments.Count = 0) OrElse Not (arguments.Item(0).StartsWith(eFirma.prefix))) Then Throw New Exception("Error al cargar el usuario")
 
             Dim uri = New Uri(arguments.Item(0))
             SessionId = uri.Host
-            Dim parameters = New Specialized.NameValueCollection
-            parameters = System.Web.HttpUtility.ParseQueryString(uri.Query)
+            Dim parameters = System.Web.HttpUtility.ParseQueryString(uri.Query)
 
             If (parameters.HasKeys And parameters.Keys.Count = eFirma.paramCounter) Then
                 'Seteamos parametro de tiempo
@@ -141,7 +139,6 @@ Public Class eFirma
                 Throw New System.ApplicationException("No tiene una identificación válida asociada.")
             End If
             'Indicamos al webservice que nosarrogamos la session
-            Dim canContinue As Boolean = True
             Dim result = New Zaltetro.FacturaEnLinea.CertificateTool.efToken.ResponseUser
             Try
                 Dim customer = New Zaltetro.FacturaEnLinea.CertificateTool.efToken.tokenoperationsSoapClient
@@ -150,8 +147,7 @@ Public Class eFirma
                 customer.Close()
 
             Catch ex As Exception
-                Dim errorDetails = ""
-                errorDetails = ex.Message
+                Dim errorDetails = ex.Message
                 Dim ex2 As Exception = ex.InnerException
                 While ex2 IsNot Nothing
                     errorDetails = errorDetails & vbCrLf & ex2.Message
@@ -228,7 +224,6 @@ Public Class eFirma
                 Return
             End If
             'need a long Session ID
-            Dim rsaParams As String = ""
             Dim targetString As String = SessionId & DateTime.UtcNow.ToString()
             Dim byteString As Byte() = System.Text.Encoding.UTF8.GetBytes(targetString)
 
@@ -236,9 +231,7 @@ Public Class eFirma
             Dim ResultAsBytes As Byte() = signer.SignBytes(byteString, True, False)
             'get the signature of SessionID for processing Login
             If ResultAsBytes Is Nothing Then Throw New System.ApplicationException("No se puedo realizar el proceso.")
-            rsaParams = Convert.ToBase64String(ResultAsBytes)
             'Comprobamos autorizacion de sesion
-            Dim canContinue As Boolean = True
             Dim autorizeResult = New Zaltetro.FacturaEnLinea.CertificateTool.efToken.ResponseBase
             Try
                 Dim autorizeService = New Zaltetro.FacturaEnLinea.CertificateTool.efToken.tokenoperationsSoapClient
@@ -247,8 +240,7 @@ Public Class eFirma
                 autorizeService.Close()
 
             Catch ex As Exception
-                Dim errorDetails = ""
-                errorDetails = ex.Message
+                Dim errorDetails = ex.Message
                 Dim ex2 As Exception = ex.InnerException
                 While ex2 IsNot Nothing
                     errorDetails = errorDetails & vbCrLf & ex2.Message
