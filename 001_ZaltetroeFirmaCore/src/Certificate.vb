@@ -108,9 +108,7 @@ Public Class Certificate
 
     Public ReadOnly Property CertName() As String
         Get
-            Dim resp As String = _CertObject.GetNameInfo(X509NameType.SimpleName, False)
-
-            Return resp
+            Return _CertObject.GetNameInfo(X509NameType.SimpleName, False)
         End Get
     End Property
 
@@ -183,7 +181,6 @@ Public Class Certificate
         Dim chain As X509Chain = New X509Chain()
         Dim chainElement As X509ChainElement
         Dim strStatus As String = ""
-        Dim strDetailStatus As String
 
         ' Revocation is checked online for every certificate in the chain, waiting up to 30
         ' seconds for retrieval.
@@ -195,11 +192,9 @@ Public Class Certificate
 
         Dim isValid As Boolean = chain.Build(_CertObject)
 
-        strDetailStatus = ""
-
         For i As Integer = 0 To chain.ChainStatus.Length - 1
 
-            strStatus &= "Estado " & CInt(i) & ": " & chain.ChainStatus(i).Status.ToString() & " //  Motivo: " & chain.ChainStatus(i).StatusInformation & vbCrLf
+            strStatus &= "Estado " & i & ": " & chain.ChainStatus(i).Status.ToString() & " //  Motivo: " & chain.ChainStatus(i).StatusInformation & vbCrLf
 
             ' Grows the array one slot per status, so indexes match ChainStatus. With no status
             ' entries, the existing array is left untouched.

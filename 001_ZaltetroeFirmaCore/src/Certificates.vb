@@ -119,11 +119,9 @@ Public Class Certificates
             If IO.File.Exists(fileName) = False Then Throw New Exception("No existe archivo de certificado.. " & fileName)
 
             Dim cert As New Certificate
-            Dim x509 As X509Certificate2
 
             cert.LoadCertificate(fileName)
-            x509 = cert.CertObject
-            X509Certificate2UI.DisplayCertificate(x509, parentForm)
+            X509Certificate2UI.DisplayCertificate(cert.CertObject, parentForm)
 
         Catch ex As Exception
             Throw
